@@ -1,7 +1,8 @@
 ''' <summary>
 ''' Finds the real roots of a polynomial with real coefficients. Roots of each derivative bracket
 ''' the roots of the next higher one, bisection refines them, and each accepted root is divided out
-''' of p.
+''' of p. What p keeps then has only non-real roots, which Newton's method finds in the complex
+''' plane.
 ''' </summary>
 Public Class ImaginaryRootsFinder
     Dim initialP, p As Polynomial
@@ -11,6 +12,7 @@ Public Class ImaginaryRootsFinder
     Dim derivatives() As Polynomial = Array.Empty(Of Polynomial) 'Auxiliar
     Dim Bounds() As List(Of Complex) = Array.Empty(Of List(Of Complex)) 'Interval  , Auxiliar
     Dim roots As New List(Of Complex)  'Result
+    Dim imaginaryRoots As New List(Of Complex)  'Result, non-real roots
     Friend upper As Complex
 
     Sub New(p As Polynomial)
@@ -49,6 +51,7 @@ Public Class ImaginaryRootsFinder
             ParseFromString = New ImaginaryRootsFinder(pol)
             ' Roots are computed here, so GetRealRoots is ready once this returns.
             ParseFromString.FindRoots()
+            ParseFromString.FindImaginaryRoots()
 
 
         Catch ex As Exception
@@ -67,6 +70,12 @@ Public Class ImaginaryRootsFinder
             Return roots.ToArray
         End Get
 
+    End Property
+
+    Public ReadOnly Property GetImaginaryRoots() As Complex()
+        Get
+            Return imaginaryRoots.ToArray
+        End Get
     End Property
 
     Private Function FindRoots() As Complex()
@@ -95,7 +104,7 @@ Public Class ImaginaryRootsFinder
                         If n = degree Then
                             'Bounds(n) contains exactly 2 values, stops the loop
                             p = AddRoot(result)
-                            Polynomial.opRuffini(pAux.resto, sVar, New Complex(result))
+                            Polynomial.opRuffini(pAux, sVar, New Complex(result))
                             If pAux.Degree = 0 Then Exit Try
                             coefficients(degree) = pAux.ToComplexArrayCoefficients
                             derivatives(degree) = pAux     'La última derivada en realidad es p dividido por (x-r1)...(x-rk).
@@ -113,7 +122,7 @@ Public Class ImaginaryRootsFinder
                             If (Math.Abs(r) < upper.opModulo * 10 ^ (-16 + degree)) Then
                                 'Divide
                                 p = AddRoot(result)
-                                Polynomial.opRuffini(pAux.resto, sVar, New Complex(result))
+                                Polynomial.opRuffini(pAux, sVar, New Complex(result))
                                 If pAux.Degree = 0 Then Exit Try
                                 ' The deflated polynomial gets a new derivative chain, so it is
                                 ' solved recursively. Its roots are appended and the outer search
@@ -135,6 +144,26 @@ Public Class ImaginaryRootsFinder
     End Function
 
 
+    ''' <summary>
+    ''' Finds the roots of p, which FindRoots has left with the non-real roots only: Newton's
+    ''' method from a non-real start, then each root is divided out before the next one.
+    ''' </summary>
+    Private Sub FindImaginaryRoots()
+        Dim q As New Polynomial(p)
+        Do While q.Degree > 0
+            Dim coefficients() As Complex = q.ToComplexArrayCoefficients
+            Dim derivative() As Complex = q.Derivative(sVar).ToComplexArrayCoefficients
+            Dim x As New Complex(0.5, 1)
+            ' Always runs 200 steps, as bisection runs 200 halvings.
+            For k As Integer = 1 To 200
+                x -= q.EvalComplexFromCoefficients(coefficients, x) / q.EvalComplexFromCoefficients(derivative, x)
+            Next
+            imaginaryRoots.Add(x)
+            Polynomial.opRuffini(q, sVar, x)
+        Loop
+        imaginaryRoots.Sort()
+    End Sub
+
     Public Function AddRoot(root As Complex) As Polynomial
         Dim coefficents() As Complex = p.ToComplexArrayCoefficients
         Dim e As Complex = p.EvalComplexFromCoefficients(coefficents, New Complex(root))
@@ -145,7 +174,7 @@ Public Class ImaginaryRootsFinder
         ' Only a root that passes is recorded and divided out. p is returned either way.
         If e.opModulo < 10 ^ -15 OrElse e.opModulo <= Math.Abs(upper.opModulo * maxError) Then
             roots.Add(root)
-            Polynomial.opRuffini(p.resto, sVar, New Complex(root))
+            Polynomial.opRuffini(p, sVar, New Complex(root))
         End If
         Return p
     End Function
@@ -178,9 +207,8 @@ Public Class ImaginaryRootsFinder
     End Sub
 
     Public Function UBounds(p As Polynomial) As Complex
-        ' Start value has modulus about 1.414e10. Only a ratio 1 + |aj|/|an| above that replaces
-        ' it.
-        Dim mayor As New Complex(10 ^ 10, 10 ^ 10)
+        ' Bound on the modulus of every root: 1 + max |aj|/|an|, returned as a real number.
+        Dim mayor As New Complex(0, 0)
         Dim modulo As Double = mayor.opModulo
         Dim degree As Integer = CInt(p.Degree)
         Dim modAt As Double = p.LeadingTerm.ToComplex.opModulo
@@ -189,7 +217,7 @@ Public Class ImaginaryRootsFinder
             Dim modAj As Double = aCoeff(j).opModulo
             If (modulo < 1 + (modAj / modAt)) Then
                 modulo = 1 + modAj / modAt
-                mayor = aCoeff(j) / modAt
+                mayor = New Complex(modulo, 0)
             End If
         Next
         Return mayor
@@ -201,8 +229,8 @@ Public Class ImaginaryRootsFinder
         Dim yb As Complex = p.EvalComplexFromCoefficients(coefficients, b)
         Dim yc As New Complex(10 ^ 10, 10 ^ 10)
         Dim c As Complex
-        Dim ysigno As Integer = IIf(ya.pRe.ToDouble = Math.Sign(ya.pIm.ToDouble), 1, -1)
-        Dim ybsigno As Integer = IIf(yb.pRe.ToDouble = Math.Sign(yb.pIm.ToDouble), 1, -1)
+        Dim ysigno As Integer = Math.Sign(ya.pRe.ToDouble)
+        Dim ybsigno As Integer = Math.Sign(yb.pRe.ToDouble)
 
         If ysigno = ybsigno Then Return False
 
@@ -211,7 +239,7 @@ Public Class ImaginaryRootsFinder
         Do
             c = (a + b) * Complex.oneHalf
             yc = p.EvalComplexFromCoefficients(coefficients, c)
-            Dim computedSign As Integer = IIf(yc.pRe.ToDouble = Math.Sign(yc.pIm.ToDouble), 1, -1)
+            Dim computedSign As Integer = Math.Sign(yc.pRe.ToDouble)
             If computedSign = ybsigno Then
                 b = c
             Else
@@ -229,6 +257,14 @@ Public Class ImaginaryRootsFinder
         ToString = ""
         For Each r As Complex In roots
             ToString &= r.ToString & vbCrLf
+        Next
+    End Function
+
+    Public Function ToStringImaginaryRoots() As String
+        ' One root per line, each ending in CRLF, like ToString.
+        ToStringImaginaryRoots = ""
+        For Each r As Complex In imaginaryRoots
+            ToStringImaginaryRoots &= r.ToString & vbCrLf
         Next
     End Function
 

@@ -11,8 +11,8 @@ Class MainWindow
             System.Globalization.CultureInfo.CurrentCulture = New System.Globalization.CultureInfo("en-US")
             ' Timing covers both the parsing and the root search.
             Dim tiempo1 As Long = Now.Ticks
-            Dim oPolyImaginaryRoots As RealRootsFinder = RealRootsFinder.ParseFromString(tbPolynomial.Text)
-            tbRoots.Text = "From polynomial " & vbCrLf & oPolyImaginaryRoots.GetInitialPolynomial.ToString & vbCrLf & vbCrLf
+            Dim oPolyImaginaryRoots As ImaginaryRootsFinder = ImaginaryRootsFinder.ParseFromString(tbPolynomial.Text)
+            tbRoots.Text = "From polynomial " & vbCrLf & oPolyImaginaryRoots.GetPolynomial.ToString & vbCrLf & vbCrLf
             tbRoots.Text &= "Real Roots are:" & vbCrLf
             If oPolyImaginaryRoots.GetRealRoots.Length = 0 Then
                 tbRoots.Text &= "No real roots where found."
