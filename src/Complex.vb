@@ -28,13 +28,9 @@ Public Class Complex
         Return re
     End Function
 
-    ' The real and imaginary parts, each as a real Complex.
+    ' The real part, as a real Complex.
     Public Function pRe() As Complex
         Return New Complex(re, 0)
-    End Function
-
-    Public Function pIm() As Complex
-        Return New Complex(im, 0)
     End Function
 
     Public Shared Operator +(a As Complex, b As Complex) As Complex
