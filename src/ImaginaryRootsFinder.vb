@@ -26,7 +26,7 @@ Public Class ImaginaryRootsFinder
         Me.p = New Polynomial(p)
         Me.initialP = New Polynomial(p)
 
-        initialDegree = CInt(p.Degree)
+        initialDegree = p.Degree
         sVar = p.GetVars(0)
 
         ObtainDerivatives(p)
@@ -181,7 +181,7 @@ Public Class ImaginaryRootsFinder
 
 
     Public Sub ObtainDerivatives(p As Polynomial)
-        degree = CInt(p.Degree)
+        degree = p.Degree
         Dim sVar As String = p.GetVars(0)
         ' derivatives(k) has degree k, and derivatives(degree) is p itself. For degree 3: (3)=p,
         ' (2)=p', (1)=p''.
@@ -210,7 +210,7 @@ Public Class ImaginaryRootsFinder
         ' Bound on the modulus of every root: 1 + max |aj|/|an|, returned as a real number.
         Dim mayor As New Complex(0, 0)
         Dim modulo As Double = mayor.opModulo
-        Dim degree As Integer = CInt(p.Degree)
+        Dim degree As Integer = p.Degree
         Dim modAt As Double = p.LeadingTerm.ToComplex.opModulo
         Dim aCoeff() As Complex = p.ToComplexArrayCoefficients
         For j As Integer = degree - 1 To 0 Step -1
