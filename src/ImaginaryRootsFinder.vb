@@ -98,7 +98,6 @@ Public Class ImaginaryRootsFinder
                     Dim a As Complex = Bounds(n)(ii)
                     Dim b As Complex = Bounds(n)(ii + 1)
                     Dim divisor As New Polynomial(Me.derivatives(n))
-                    Dim resto As New Polynomial(sVar)
 
                     If bisection(divisor, coefficients(n), a, b, result) Then
                         If n = degree Then
@@ -224,10 +223,9 @@ Public Class ImaginaryRootsFinder
     End Function
 
     Public Function bisection(p As Polynomial, coefficients() As Complex, a As Complex, b As Complex, ByRef result As Complex) As Boolean
-        Dim maximo As Double = (b.opModulo - a.opModulo)
         Dim ya As Complex = p.EvalComplexFromCoefficients(coefficients, a)
         Dim yb As Complex = p.EvalComplexFromCoefficients(coefficients, b)
-        Dim yc As New Complex(10 ^ 10, 10 ^ 10)
+        Dim yc As Complex
         Dim c As Complex
         Dim ysigno As Integer = Math.Sign(ya.pRe.ToDouble)
         Dim ybsigno As Integer = Math.Sign(yb.pRe.ToDouble)

@@ -4,7 +4,6 @@ Class MainWindow
     Dim p As Polynomial
 
     Private Sub btnRoots_Click(sender As Object, e As RoutedEventArgs) Handles btnRoots.Click
-        Dim parse As New parseMatrix
         Try
             ' Forces "." as the decimal separator for parsing and for the displayed numbers,
             ' whatever the user's locale.
