@@ -188,8 +188,7 @@ Public Class ImaginaryRootsFinder
         ReDim coefficients(degree)  'Coefficients of Derivatives
         derivatives(degree) = New Polynomial(p)   ' Not derivative
         For j As Integer = degree - 1 To 1 Step -1
-            Dim auxP As New Polynomial(derivatives(j + 1))
-            derivatives(j) = New Polynomial(auxP.Derivative(sVar))
+            derivatives(j) = derivatives(j + 1).Derivative(sVar)
             coefficients(j) = derivatives(j).ToComplexArrayCoefficients
         Next
         ' When degree is 1 the loop does not run, and coefficients(1) comes only from this line.
