@@ -164,8 +164,8 @@ Public Class ImaginaryRootsFinder
     End Sub
 
     Public Function AddRoot(root As Complex) As Polynomial
-        Dim coefficents() As Complex = p.ToComplexArrayCoefficients
-        Dim e As Complex = p.EvalComplexFromCoefficients(coefficents, New Complex(root))
+        Dim coefficients() As Complex = p.ToComplexArrayCoefficients
+        Dim e As Complex = p.EvalComplexFromCoefficients(coefficients, New Complex(root))
         ' Tolerance factor is |root| for |root| >= 1, otherwise 1/|root|. For root 0.25 it is 4.
         Dim maxError As Double = IIf(root.opModulo >= 1, root.opModulo, Math.Abs(1 / root.opModulo))
         ' Near-zero roots would blow up 1/|root|, so a fixed degree-based value is used instead.
